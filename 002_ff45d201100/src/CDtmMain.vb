@@ -9,9 +9,7 @@ Imports System.Reflection
 
 Imports IKS.DTM.FDT.Runtime
 
-<Guid("483CE214-851E-4085-8741-022A1AF4543B"), _
- ClassInterface(ClassInterfaceType.None), _
- ComVisible(True), _
+<ComVisible(True), _
  ProgId(CDtmMain.ProgIdId), _
  ComClass(CDtmMain.ClassId, CDtmMain.InterfaceId, CDtmMain.EventsId)> _
 Public Class CDtmMain

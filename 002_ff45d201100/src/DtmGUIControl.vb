@@ -8,14 +8,12 @@ Imports IKS.DTM.FDT.Runtime
 
 <ComClass(CDtmGUIControl.ClassId, CDtmGUIControl.InterfaceId, CDtmGUIControl.EventsId), _
 ComVisible(True), _
-Guid("69F563C1-4F2B-417c-81E0-FC106AF387C4"), _
-ClassInterface(ClassInterfaceType.None), _
 ProgId(CDtmGUIControl.ProgIdId)> Partial Public Class CDtmGUIControl
 
     '   --- Constants    
     Public Const ClassId As String = "69F563C1-4F2B-417c-81E0-FC106AF387C4"
     ''' <summary>
-    ''' ComClass pairs these with ClassId, which must equal the Guid attribute; changing any
+    ''' ComClass pairs these with ClassId, which is the class's COM Guid; changing any
     ''' identifier breaks hosts registered against the old one.
     ''' </summary>
     Public Const InterfaceId As String = "5EC0D3BE-F14E-450f-8C3D-410B82339E74"

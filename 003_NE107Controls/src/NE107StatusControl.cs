@@ -69,7 +69,7 @@ namespace NE107Controls
 			#endregion
 
 			m_appPath			= a_env.AppPath;
-			string background	= Path.Combine(m_appPath, @"Resources\NE107_Background.png");
+			string background	= Path.Combine(m_appPath, "Resources", "NE107_Background.png");
 			m_categoryBorderPictureBox.Image = Image.FromFile(background);
 
 
@@ -82,6 +82,7 @@ namespace NE107Controls
 
 				m_statusTreeView.ImageList				= m_imageList;
 				m_statusTreeView.AfterSelect			+= new TreeViewEventHandler(StatusTreeView_AfterSelect);
+				m_statusTreeView.SizeChanged			+= new EventHandler(StatusTreeView_SizeChanged);
 
 				this.SetLanguage(base.AppEnvironment.Language);
 			}

@@ -249,7 +249,7 @@ Partial Public Class CZeroCalibration
                         ' ranges.
                         ReadFromDevice(FunctionArguments(ZERO_CALIB_RESULT))
                     Case eCalibResult.ZeroCalibInProgress_0 To eCalibResult.ZeroCalibInProgress_100
-                        ProgressBar1.Value = (FunctionArguments(ZERO_CALIB_RESULT).IntValue - 64) * 10
+                        ProgressBar1.Value = (FunctionArguments(ZERO_CALIB_RESULT).IntValue - 128) * 10
 
                         ReadFromDevice(FunctionArguments(ZERO_CALIB_RESULT))
                     ' Both success codes end the calibration and release the connection opened for

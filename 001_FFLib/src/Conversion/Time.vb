@@ -394,7 +394,7 @@ Public Class Time
 	End Function
 
 	' Convert a FF-TimeValue to GUI-format
-	Private Shared Function GetGUI_TimeValue(ByVal a_TimeValue As String) _
+	Friend Shared Function GetGUI_TimeValue(ByVal a_TimeValue As String) _
 			As String
 		Try
 			Return CHexHelper.GetLongFromHex(a_TimeValue, True).ToString
@@ -404,7 +404,7 @@ Public Class Time
 	End Function
 
 	' Convert a GUI-TimeValue to FF-format
-	Private Shared Function GetFF_TimeValue(ByVal a_GUITimeValue As String) _
+	Friend Shared Function GetFF_TimeValue(ByVal a_GUITimeValue As String) _
 			As String
 		Try
 			' Always emits 16 hex characters, i.e. a 64-bit value.
