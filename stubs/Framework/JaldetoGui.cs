@@ -91,11 +91,14 @@ namespace JALDETO.GUI
 
 	/// <summary>
 	/// The base of a GUI function's page: a title from TranslatorKey, the wizard bar at the bottom
-	/// (Back, Next, Cancel) and the device transfers of its arguments. A transfer completes later,
-	/// from the page's message loop, with CommTransactionsFinished or CommTransactionsFinishedWithError.
+	/// (Back, Next, Cancel) and the device transfers of its arguments. A transfer completes a little
+	/// later, from the page's message loop, with CommTransactionsFinished or CommTransactionsFinishedWithError.
 	/// </summary>
 	public class CJaldetoAuxGUIMethod : UserControl, IExternGUIControl
 	{
+		/// <summary>Milliseconds a device transfer takes; the page stays responsive meanwhile.</summary>
+		private const int TransferTime = 20;
+
 		public CJaldetoProgressBar CJaldetoProgressBar1;
 		private readonly CJaldetoLabel m_title = new CJaldetoLabel();
 		private int m_state;
@@ -188,8 +191,10 @@ namespace JALDETO.GUI
 
 		private void Transfer(IFunctionArgument a_arg, bool a_write)
 		{
-			BeginInvoke((MethodInvoker)delegate
+			var timer = new Timer { Interval = TransferTime };
+			timer.Tick += delegate
 			{
+				timer.Dispose();
 				try
 				{
 					if (a_write)
@@ -205,7 +210,8 @@ namespace JALDETO.GUI
 				}
 				if (CommTransactionsFinished != null)
 					CommTransactionsFinished();
-			});
+			};
+			timer.Start();
 		}
 
 		/// <summary>Closes the frame's window, which asks Close(); without a window it asks Close() itself.</summary>

@@ -38,9 +38,11 @@ Module Helpers
 
     ''' <summary>Lets the page's pending device transfers complete.</summary>
     Public Sub Pump()
-        For i As Integer = 1 To 50
+        Dim l_End As Date = Now.AddMilliseconds(400)
+        Do
             System.Windows.Forms.Application.DoEvents()
-        Next
+            Thread.Sleep(5)
+        Loop While Now < l_End
     End Sub
 
     Public Function Find(Of T As System.Windows.Forms.Control)(ByVal a_Page As System.Windows.Forms.Control, ByVal a_Name As String) As T
