@@ -24,6 +24,10 @@ namespace NE107Controls
 
 		private string m_appPath;
 
+		// Bold fonts of the two rich edits, made once and disposed with the control.
+		private Font m_categoryBoldFont = new Font("Arial", 10.0f, FontStyle.Bold);
+		private Font m_descriptionBoldFont;
+
 
 		#endregion
 
@@ -108,6 +112,9 @@ namespace NE107Controls
 				{
 					components.Dispose();
 				}
+				m_categoryBoldFont.Dispose();
+				if (m_descriptionBoldFont != null)
+					m_descriptionBoldFont.Dispose();
 			}
 
 			base.Dispose(disposing);
@@ -353,7 +360,10 @@ namespace NE107Controls
 				{
 					m_categoryBorderPictureBox.Visible	= true;
 					m_categoryPictureBox.Visible		= true;
+					Image oldImage						= m_categoryPictureBox.Image;
 					m_categoryPictureBox.Image			= Image.FromFile(Path.Combine(m_appPath, cat.symbolName));
+					if (oldImage != null)
+						oldImage.Dispose();
 
 					m_categoryRichEdit.Left	= m_categoryBorderPictureBox.Right + 10;
 				}
@@ -366,7 +376,7 @@ namespace NE107Controls
 				}
 
 				Font   stdFont  = m_categoryRichEdit.SelectionFont;
-				Font   boldFont = new Font("Arial", 10.0f, FontStyle.Bold);
+				Font   boldFont = m_categoryBoldFont;
 
 				m_categoryRichEdit.Text = "";
 
@@ -406,7 +416,9 @@ namespace NE107Controls
 
 				//set standard/bold font:
 				stdFont  = m_descriptionRichEdit.SelectionFont;
-				boldFont = new Font(stdFont, FontStyle.Bold);
+				if (m_descriptionBoldFont == null)
+					m_descriptionBoldFont = new Font(stdFont, FontStyle.Bold);
+				boldFont = m_descriptionBoldFont;
 
 
 
@@ -466,6 +478,10 @@ namespace NE107Controls
 					{
 						m_mappingHintLabel.Visible	= false;
 					}
+				}
+				else
+				{
+					m_mappingHintLabel.Visible	= false;
 				}
 			}
 			catch(Exception exc)

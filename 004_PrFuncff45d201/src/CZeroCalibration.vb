@@ -230,6 +230,7 @@ Partial Public Class CZeroCalibration
                         ReadFromDevice(FunctionArguments(ZERO_CALIB_RESULT))
                     Case eCalibType.Factory
                         m_CommState = eCommState.NoComm
+                        AppEnvironment.Communication.closeConnection()
 
                         lbl_CurrentStepDescription.Caption = Translator.GetEntry("ZeroCalibrationResult2")
                         lbl_CurrentStepDescription.TranslatorKey = "ZeroCalibrationResult2"

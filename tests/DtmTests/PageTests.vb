@@ -40,7 +40,7 @@ Public Class PageTests
     <Fact>
     Public Sub ZeroCalibration_FactoryAndAutomaticWithProgress_Succeed()
         Dim l_Page As CJaldetoAuxGUIMethod = Nothing
-        Assert.Equal("Device: connection opened (BlockPermission)" & NL & "Device: ZeroCalib = 8 written" & NL, Calibrate("ZeroCalib 0", 0, l_Page))
+        Assert.Equal("Device: connection opened (BlockPermission)" & NL & "Device: ZeroCalib = 8 written" & NL & "Device: connection closed" & NL, Calibrate("ZeroCalib 0", 0, l_Page))
         Assert.Equal("Zero calibration finished successfully.", Description(l_Page).Text)
 
         Assert.Equal("Device: connection opened (BlockPermission)" & NL & "Device: ZeroCalib = 10 written" & NL & "Device: connection closed" & NL,

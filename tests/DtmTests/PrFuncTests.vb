@@ -107,6 +107,15 @@ Public Class PrFuncTests
         Assert.Equal("0..80", CFunctionCalls.GetRangeForDeviation(Args("A=20", "B=100", "LiveZero=1"), Env()))
         Assert.Equal("0.." & CStr(Single.MaxValue), CFunctionCalls.GetRangeForDeviation(Args("A=1E+39", "B=0", "LiveZero=1"), Env()))
         Assert.Equal("9..55", CFunctionCalls.GetRangePlusMinusPercent(Args("Max=50", "Min=10", "Percent=10"), Env()))
+
+        ' Under a culture with a decimal comma the range keeps its decimal point.
+        Dim l_Env = Env()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal("-79.5..0", CFunctionCalls.GetRangeForDeviation(Args("A=100", "B=20.5", "LiveZero=0"), l_Env))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+        End Try
     End Sub
 
 End Class

@@ -384,7 +384,8 @@ Namespace GeneralUse
                 Dim l_nDeviation As Single = Math.Abs(l_nMax - l_nMin)
                 ' Status 0 (live zero on) yields a range below zero, and any other value yields
                 ' one above it. Example: 100 and 20 give a deviation of 80, so "-80..0" or
-                ' "0..80". CStr uses the current culture's decimal separator.
+                ' "0..80". CStr uses the current culture's decimal separator; a decimal comma is
+                ' turned into a point on return, as in GetRangePlusMinusPercent.
                 If a_args(2).IntValue = 0 Then
                     l_StrRange = CStr(-l_nDeviation) & "..0"
                 Else
@@ -399,7 +400,7 @@ Namespace GeneralUse
                 End If
             End Try
 
-            Return l_StrRange
+            Return l_StrRange.Replace(",", ".")
         End Function
 
         Public Shared Function GetRangePlusMinusPercent(ByVal a_args() As IFunctionArgument, ByVal a_env As IAppEnvironment) As String
