@@ -52,7 +52,7 @@ Class CHexHelper
 
     End Function
 
-    Friend Shared Function GetHexFromLong(ByVal a_Long As Long, ByVal a_StrLen As Integer, ByVal a_MSB_Filst As Boolean) As String
+    Friend Shared Function GetHexFromLong(ByVal a_Long As Long, ByVal a_StrLen As Integer, ByVal a_MSB_First As Boolean) As String
         Dim l_hexstr As New ICS.DTM.Comm_PB.BMCP.CHexString()
         l_hexstr.ConvertFromNumber(a_Long, 0)
 
@@ -68,7 +68,7 @@ Class CHexHelper
         End If
         ' Byte order is reversed only after the length is fixed, so padding zeros end up in the
         ' last bytes.
-        If (Not a_MSB_Filst) Then
+        If (Not a_MSB_First) Then
             l_str = RotateHexString(l_str)
         End If
         Return l_str
@@ -116,10 +116,10 @@ Class CHexHelper
     End Function
 
 
-    Friend Shared Function GetLongFromHex(ByVal a_Hex As String, ByVal a_MSB_Filst As Boolean) As Long
+    Friend Shared Function GetLongFromHex(ByVal a_Hex As String, ByVal a_MSB_First As Boolean) As Long
         ' Puts least-significant-first input into most-significant-first order before parsing, the
         ' reverse of GetHexFromLong.
-        If (Not a_MSB_Filst) Then
+        If (Not a_MSB_First) Then
             a_Hex = RotateHexString(a_Hex)
         End If
 

@@ -290,13 +290,13 @@ Namespace GeneralUse
             'Return value is converted data or original data.
             '*****************************************************************************************************
             Dim l_sReturned As String
-            Dim l_sRecieved As String
+            Dim l_sReceived As String
 
             If a_args(0).IntValue Then
                 'This call is received from device
                 Try
-                    l_sRecieved = CUtils.GetGUI_TimeValue(a_args(1).Value)
-                    l_sReturned = l_sRecieved
+                    l_sReceived = CUtils.GetGUI_TimeValue(a_args(1).Value)
+                    l_sReturned = l_sReceived
                 Catch
                     'The value may not be a valid time value obtained while read operation 
                     '(default value for variable, out of scale value, etc...)
@@ -307,12 +307,12 @@ Namespace GeneralUse
                 ' Both an exception and an empty result return a_args(2), so an invalid entry is
                 ' never sent as an empty value.
                 Try
-                    l_sRecieved = CUtils.GetFF_TimeValue(a_args(1).Value)
-                    If l_sRecieved = "" Then
+                    l_sReceived = CUtils.GetFF_TimeValue(a_args(1).Value)
+                    If l_sReceived = "" Then
                         'This means value was invalid
                         l_sReturned = a_args(2).Value
                     Else
-                        l_sReturned = l_sRecieved
+                        l_sReturned = l_sReceived
                     End If
                 Catch ex As Exception
                     l_sReturned = a_args(2).Value
