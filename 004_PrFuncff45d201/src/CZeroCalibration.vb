@@ -47,7 +47,7 @@ Partial Public Class CZeroCalibration
 
     Private Sub MyInitialize()
         Translator.AddDictionaryFile("PrFunc_ff45d2")
-        Translator.AddDictionaryFile("DTMDataModel")
+        Translator.AddDictionaryFile(CLibTypes.DATA_MODEL_DICTIONARY_FILE_NAME)
 
         Translator.RegisterCtrl(lbl_CalibType)
 
@@ -244,13 +244,13 @@ Partial Public Class CZeroCalibration
                     Case eCalibResult.ZeroCalibInProgress_Auto_0 To eCalibResult.ZeroCalibInProgress_Auto_100
                         ' Automatic progress codes 64 to 74 map to 0 to 100 percent; for example,
                         ' 67 gives (67 - 64) * 10 = 30.
-                        ProgressBar1.Value = (FunctionArguments(ZERO_CALIB_RESULT).IntValue - 64) * 10
+                        ProgressBar1.Value = (FunctionArguments(ZERO_CALIB_RESULT).IntValue - eCalibResult.ZeroCalibInProgress_Auto_0) * 10
 
                         ' Polling continues until the device reports a code outside the progress
                         ' ranges.
                         ReadFromDevice(FunctionArguments(ZERO_CALIB_RESULT))
                     Case eCalibResult.ZeroCalibInProgress_0 To eCalibResult.ZeroCalibInProgress_100
-                        ProgressBar1.Value = (FunctionArguments(ZERO_CALIB_RESULT).IntValue - 128) * 10
+                        ProgressBar1.Value = (FunctionArguments(ZERO_CALIB_RESULT).IntValue - eCalibResult.ZeroCalibInProgress_0) * 10
 
                         ReadFromDevice(FunctionArguments(ZERO_CALIB_RESULT))
                     ' Both success codes end the calibration and release the connection opened for
