@@ -455,7 +455,7 @@ namespace NE107Controls
 					string meas = Language.Translator.Translate(m_translator, evt.measuresRef);
 					if (meas.Length > 0)
 					{
-						langText = Environment.NewLine + Environment.NewLine + Language.Translator.Translate(m_translator, Constants.TEXTREF_EVENTMEAS) + Environment.NewLine;;
+						langText = Environment.NewLine + Environment.NewLine + Language.Translator.Translate(m_translator, Constants.TEXTREF_EVENTMEAS) + Environment.NewLine;
 
 						m_descriptionRichEdit.SelectionFont = boldFont;
 						m_descriptionRichEdit.AppendText	(langText);
