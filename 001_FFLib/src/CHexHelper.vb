@@ -145,7 +145,7 @@ Class CHexHelper
                 Case "a"c To "f"c
                     ln = CByte(AscW(a_c) - &H61 + &HA)
                 Case Else
-                    Return CType(0, Byte)
+                    Return 0
             End Select
             Return ln
         Catch e As Exception

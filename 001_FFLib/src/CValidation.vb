@@ -12,7 +12,6 @@ Imports IKS.DTM.PrivateFunctions
         Dim l_ModeBlockTargetRange As String = ""
         Dim Counter As Integer
         For Counter = 0 To 7
-            Dim Test As Integer = 2 ^ Counter
             If (a_args(m_Input_TargetRange).IntValue And 2 ^ Counter) = 2 ^ Counter Then
                 l_ModeBlockTargetRange = l_ModeBlockTargetRange & CInt(2 ^ Counter) & ","
             End If

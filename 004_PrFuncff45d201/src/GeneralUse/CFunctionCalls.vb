@@ -462,12 +462,11 @@ Namespace GeneralUse
                 l_sCaption = "Exception occured in " & MethodBase.GetCurrentMethod().ReflectedType.ToString & "." & MethodBase.GetCurrentMethod().Name
 
                 Dim l_sMessage As String
-                l_sMessage = ("Exception occured in " _
-                & (Environment.NewLine & ("Assembly: " _
-                & (Assembly.GetExecutingAssembly.ToString & (Environment.NewLine & ("Function: " _
-                & (MethodBase.GetCurrentMethod().ReflectedType.ToString & ("." _
-                & (MethodBase.GetCurrentMethod().Name & (Environment.NewLine & ("Exception Source: " _
-                & (ex.Source & (Environment.NewLine & ("Exception Message: " & ex.Message))))))))))))))
+                l_sMessage = "Exception occured in " & Environment.NewLine &
+                             "Assembly: " & Assembly.GetExecutingAssembly.ToString & Environment.NewLine &
+                             "Function: " & MethodBase.GetCurrentMethod().ReflectedType.ToString & "." & MethodBase.GetCurrentMethod().Name & Environment.NewLine &
+                             "Exception Source: " & ex.Source & Environment.NewLine &
+                             "Exception Message: " & ex.Message
                 a_env.ShowMessage(l_sMessage, l_sCaption, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
 
                 ' After the error has been shown, the caller receives Nothing instead of a
