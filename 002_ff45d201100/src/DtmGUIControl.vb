@@ -33,7 +33,7 @@ ProgId(CDtmGUIControl.ProgIdId)> Partial Public Class CDtmGUIControl
 
 #End Region
 
-#Region " Regristration / Unregistering Methods "
+#Region " Registration / Unregistering Methods "
     ''' <summary>
     ''' Returns the full display name with version, culture and key token, not just the simple name.
     ''' </summary>

@@ -493,7 +493,7 @@ namespace NE107Controls
 
 		protected void StatusTreeView_SizeChanged(System.Object sender, System.EventArgs e)
 		{
-			//do not resize when not shown jet...(edmcomponent issues)
+			//do not resize when not shown yet...(edmcomponent issues)
 			if (this.Parent == null)
 				return;
 

@@ -22,7 +22,7 @@ Namespace GeneralUse
             'transfered to/from a device. It is not called for normal writing action.
             'It is called also for menu export, device document.
             '*****************************************************************************************************
-            'Modittfications:
+            'Modifications:
             'Breaking Change.27/04/2009.Corrected to make it work also for menu export and device document 
             'which use a modified flat list in which "special tree items" are removed.
             '*****************************************************************************************************
